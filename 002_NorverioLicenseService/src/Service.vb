@@ -27,6 +27,8 @@ Public Class Service
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
             Dim mSettings As SettingsHandler = SettingsHandler.GetHandler
+            log4net.GlobalContext.Properties("LogPath") = mSettings.LogPath
+            log4net.Config.XmlConfigurator.Configure(New IO.FileInfo(IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location), "log4net.config")))
 
             If log.IsInfoEnabled Then log.Info("Service startet!")
             If log.IsInfoEnabled Then log.Info("Settings.ServiceName : " & mSettings.ServiceName)
