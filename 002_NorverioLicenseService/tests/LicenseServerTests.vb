@@ -49,10 +49,11 @@ Public Class LicenseServerTests
     End Sub
 
     ''' <summary>
-    ''' A licence file entry as the licence tool writes it: the encrypted fields as hex.
+    ''' A licence file entry for another server, as the licence tool writes it: the encrypted fields
+    ''' as hex.
     ''' </summary>
-    Private Function LicenseEntry(ByVal ProductCode As String, ByVal ServerName As String) As String
-        Dim lFields As String = "Product " & ProductCode & ";" & ProductCode & ";Customer;" & ServerName & ";OTHER-ID;5;" & Date.Today.AddYears(1).Ticks & ";" & Guid.NewGuid().ToString()
+    Private Function LicenseEntry(ByVal ProductCode As String) As String
+        Dim lFields As String = "Product " & ProductCode & ";" & ProductCode & ";Customer;OTHER-SERVER;OTHER-ID;5;" & Date.Today.AddYears(1).Ticks & ";" & Guid.NewGuid().ToString()
         Return CryptoService.ByteToHexStr(mCrypto.Encrypt(mCrypto.HexStrToByte(sLicenseKey), modConstants.LICIV, lFields))
     End Function
 
@@ -123,7 +124,7 @@ Public Class LicenseServerTests
         Assert.Equal("ERROR [4] Cannot decode request. (3)", sServer.GetLicense(Request("client-a", "PROD1", sLicenseKey)))
         Assert.StartsWith("ERROR [4] ", sServer.GetLicense("not hex"))
 
-        WriteLicenseFile(Lines30(LicenseEntry("PROD1", "OTHER-SERVER")))
+        WriteLicenseFile(Lines30(LicenseEntry("PROD1")))
         Assert.Equal("ERROR", sServer.GetLicense(LicenseRequest("client-a", "PROD1", Date.Now)))
         Assert.Contains("Server Name: OTHER-SERVER" & Environment.NewLine & "Machine ID: OTHER-ID" & Environment.NewLine & "Seats: 0", sServer.StatusInquiry())
     End Sub
@@ -132,8 +133,8 @@ Public Class LicenseServerTests
     Public Sub LicenseFile_JoinsThe30CharacterLinesOfEachEntry()
         ' Short lines before an entry are skipped; an entry ends at a shorter line, an empty line
         ' or the end of the file.
-        WriteLicenseFile("License" & vbNewLine & Lines30(LicenseEntry("PROD1", "OTHER-SERVER")) & vbNewLine & vbNewLine &
-                         Lines30(LicenseEntry("PROD2", "OTHER-SERVER")))
+        WriteLicenseFile("License" & vbNewLine & Lines30(LicenseEntry("PROD1")) & vbNewLine & vbNewLine &
+                         Lines30(LicenseEntry("PROD2")))
         sServer.GetLicense(LicenseRequest("client-a", "PROD1", Date.Now))
         sServer.GetLicense(LicenseRequest("client-a", "PROD2", Date.Now))
 
