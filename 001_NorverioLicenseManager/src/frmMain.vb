@@ -83,23 +83,23 @@ Public Class frmMain
         Try
             Cursor.Current = Cursors.WaitCursor
 
-            Dim myServiceController As ServiceController
-            myServiceController = New System.ServiceProcess.ServiceController(SettingsHandler.GetHandler.ServiceName)
+            Using myServiceController As New System.ServiceProcess.ServiceController(SettingsHandler.GetHandler.ServiceName)
 
-            Select Case myServiceController.Status
-                Case ServiceProcess.ServiceControllerStatus.Running
-                    myServiceController.[Stop]()
-                    ' Start throws unless the service is already stopped, so this waits, without a
-                    ' timeout, on the UI thread.
-                    myServiceController.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
-                    myServiceController.Start()
-                Case ServiceProcess.ServiceControllerStatus.Stopped
-                    myServiceController.Start()
-                ' Pending or paused states are left to the Windows tools.
-                Case Else
-                    MsgBox("Cannot restart license service. Please use windows administrative tools to restart service.")
-                    Exit Sub
-            End Select
+                Select Case myServiceController.Status
+                    Case ServiceProcess.ServiceControllerStatus.Running
+                        myServiceController.[Stop]()
+                        ' Start throws unless the service is already stopped, so this waits on the UI
+                        ' thread, at most 30 seconds; a service that is still stopping then ends in the Catch.
+                        myServiceController.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
+                        myServiceController.Start()
+                    Case ServiceProcess.ServiceControllerStatus.Stopped
+                        myServiceController.Start()
+                    ' Pending or paused states are left to the Windows tools.
+                    Case Else
+                        MsgBox("Cannot restart license service. Please use windows administrative tools to restart service.")
+                        Exit Sub
+                End Select
+            End Using
             Cursor.Current = Cursors.Default
             MsgBox(SettingsHandler.GetHandler.ServiceName + " was successfully restarted.")
 

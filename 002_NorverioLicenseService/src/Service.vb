@@ -39,6 +39,7 @@ Public Class Service
         Catch ex As Exception
             If log.IsErrorEnabled Then log.Error(ex.ToString)
             EventLog.WriteEntry(ex.ToString)
+            Throw
         End Try
     End Sub
 
@@ -46,7 +47,7 @@ Public Class Service
         If log.IsInfoEnabled Then log.Info("Service stopped!")
 
         If log.IsErrorEnabled Then log.Error("OnStop 1")
-        RemotingServices.Unmarshal(mRemoteObject)
+        RemotingServices.Disconnect(mLicenseServer)
         If log.IsErrorEnabled Then log.Error("OnStop 2")
         Me.mLicenseServer = Nothing
         If log.IsErrorEnabled Then log.Error("OnStop 3")
@@ -73,6 +74,7 @@ Public Class Service
         Catch ex As Exception
             If log.IsErrorEnabled Then log.Error(ex.ToString)
             EventLog.WriteEntry(ex.ToString)
+            Throw
         End Try
     End Sub
 

@@ -81,6 +81,13 @@ Public Class LicenseServerTests
     End Sub
 
     <Fact>
+    Public Sub OnStart_FailsWhileThePortIsTaken()
+        ' The service that the tests started holds RemotePort, so a second start cannot listen.
+        Dim lError As TargetInvocationException = Assert.Throws(Of TargetInvocationException)(Sub() GetType(Service).GetMethod("OnStart", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Service(), New Object() {New String() {}}))
+        Assert.IsType(Of System.Net.Sockets.SocketException)(lError.InnerException)
+    End Sub
+
+    <Fact>
     Public Sub MachineID_AnswersTheSameHardwareIdOnEveryCall()
         Dim lMachineID As String = sServer.MachineID()
         Assert.Matches("^[0-9A-F]{32}$", lMachineID)
