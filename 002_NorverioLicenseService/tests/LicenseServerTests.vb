@@ -17,10 +17,17 @@ Public Class LicenseServerTests
         modConstants.COMMIV = New Byte() {8, 7, 6, 5, 4, 3, 2, 1}
         modConstants.LICIV = New Byte() {1, 3, 5, 7, 9, 11, 13, 15}
         File.Delete(sLogFile)
-        GetType(Service).GetMethod("OnStart", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Service(), New Object() {New String() {}})
+        StartNewService()
         ChannelServices.RegisterChannel(New TcpClientChannel(), False)
         Return CType(Activator.GetObject(GetType(ILicenseServer), "tcp://localhost:" & SettingsHandler.GetHandler.RemotePort & "/NorverioLicenseServer"), ILicenseServer)
     End Function
+
+    ''' <summary>
+    ''' Starts a new Service as the service host does: through its OnStart.
+    ''' </summary>
+    Private Shared Sub StartNewService()
+        GetType(Service).GetMethod("OnStart", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Service(), New Object() {New String() {}})
+    End Sub
 
     Public Sub New()
         ' Each test starts with a new handler, no licence files and no trial file.
@@ -83,7 +90,7 @@ Public Class LicenseServerTests
     <Fact>
     Public Sub OnStart_FailsWhileThePortIsTaken()
         ' The service that the tests started holds RemotePort, so a second start cannot listen.
-        Dim lError As TargetInvocationException = Assert.Throws(Of TargetInvocationException)(Sub() GetType(Service).GetMethod("OnStart", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Service(), New Object() {New String() {}}))
+        Dim lError As TargetInvocationException = Assert.Throws(Of TargetInvocationException)(AddressOf StartNewService)
         Assert.IsType(Of System.Net.Sockets.SocketException)(lError.InnerException)
     End Sub
 
