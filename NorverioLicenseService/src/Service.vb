@@ -35,7 +35,7 @@ Public Class Service
             If log.IsInfoEnabled Then log.Info("Settings.LogPath : " & mSettings.LogPath)
             If log.IsInfoEnabled Then log.Info("Settings.RemotePort : " & mSettings.RemotePort)
 
-            InitWCFServer()
+            InitRemotingServer()
         Catch ex As Exception
             If log.IsErrorEnabled Then log.Error(ex.ToString)
             EventLog.WriteEntry(ex.ToString)
@@ -54,7 +54,7 @@ Public Class Service
         ChannelServices.UnregisterChannel(Me.mChannel)
     End Sub
 
-    Private Sub InitWCFServer()
+    Private Sub InitRemotingServer()
         Try
 
             Dim mPort As Integer = SettingsHandler.GetHandler.RemotePort
