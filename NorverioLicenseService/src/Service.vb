@@ -26,14 +26,14 @@ Public Class Service
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
-            Dim mSettings As SettingsHandler = SettingsHandler.GetHandler
-            log4net.GlobalContext.Properties("LogPath") = mSettings.LogPath
+            Dim lSettings As SettingsHandler = SettingsHandler.GetHandler
+            log4net.GlobalContext.Properties("LogPath") = lSettings.LogPath
             log4net.Config.XmlConfigurator.Configure(New IO.FileInfo(IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location), "log4net.config")))
 
             If log.IsInfoEnabled Then log.Info("Service startet!")
-            If log.IsInfoEnabled Then log.Info("Settings.ServiceName : " & mSettings.ServiceName)
-            If log.IsInfoEnabled Then log.Info("Settings.LogPath : " & mSettings.LogPath)
-            If log.IsInfoEnabled Then log.Info("Settings.RemotePort : " & mSettings.RemotePort)
+            If log.IsInfoEnabled Then log.Info("Settings.ServiceName : " & lSettings.ServiceName)
+            If log.IsInfoEnabled Then log.Info("Settings.LogPath : " & lSettings.LogPath)
+            If log.IsInfoEnabled Then log.Info("Settings.RemotePort : " & lSettings.RemotePort)
 
             InitRemotingServer()
         Catch ex As Exception
@@ -57,14 +57,14 @@ Public Class Service
     Private Sub InitRemotingServer()
         Try
 
-            Dim mPort As Integer = SettingsHandler.GetHandler.RemotePort
-            Dim mProvider As BinaryServerFormatterSinkProvider = New BinaryServerFormatterSinkProvider
-            mProvider.TypeFilterLevel = Runtime.Serialization.Formatters.TypeFilterLevel.Low
-            Dim mProperties As IDictionary = New Hashtable
-            mProperties.Item("port") = mPort
-            mProperties.Item("name") = "NorverioLicenseServerChannel"
+            Dim lPort As Integer = SettingsHandler.GetHandler.RemotePort
+            Dim lProvider As BinaryServerFormatterSinkProvider = New BinaryServerFormatterSinkProvider
+            lProvider.TypeFilterLevel = Runtime.Serialization.Formatters.TypeFilterLevel.Low
+            Dim lProperties As IDictionary = New Hashtable
+            lProperties.Item("port") = lPort
+            lProperties.Item("name") = "NorverioLicenseServerChannel"
 
-            mChannel = New Tcp.TcpServerChannel(mProperties, mProvider)
+            mChannel = New Tcp.TcpServerChannel(lProperties, lProvider)
             ChannelServices.RegisterChannel(Me.mChannel, False)
 
 

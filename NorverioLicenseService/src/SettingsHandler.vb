@@ -25,13 +25,13 @@ Public Class SettingsHandler
 
         End Try
 
-        Dim mSettingsFile As String
+        Dim lSettingsFile As String
         Try
-            mSettingsFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
-            mSettingsFile = Path.Combine(mSettingsFile, "Settings.xml")
-            If File.Exists(mSettingsFile) Then
+            lSettingsFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
+            lSettingsFile = Path.Combine(lSettingsFile, "Settings.xml")
+            If File.Exists(lSettingsFile) Then
                 mSettings = New SettingsStore
-                mSettings.ReadXml(mSettingsFile)
+                mSettings.ReadXml(lSettingsFile)
 
                 For Each aRow As SettingsStore.SettingsRow In mSettings.Settings.Rows
                     Select Case aRow.Name.ToUpperInvariant
@@ -45,7 +45,7 @@ Public Class SettingsHandler
                 Next
             End If
         Catch ex As Exception
-            If mEventLog IsNot Nothing Then mEventLog.WriteEntry("Error 1: [SettingsFile:" & mSettingsFile & "]" & vbNewLine & ex.ToString)
+            If mEventLog IsNot Nothing Then mEventLog.WriteEntry("Error 1: [SettingsFile:" & lSettingsFile & "]" & vbNewLine & ex.ToString)
         End Try
 
         Try
@@ -67,7 +67,7 @@ Public Class SettingsHandler
         End Try
 
         If mEventLog IsNot Nothing Then mEventLog.WriteEntry("SettingsInitalized " &
-                                  "[SettingsFile:" & mSettingsFile & "]" &
+                                  "[SettingsFile:" & lSettingsFile & "]" &
                                   "[LicenseFolder: " & mLicenseFolder & "]" &
                                   "[TrialFolder:" & mTrialFolder & "]")
     End Sub
