@@ -1,6 +1,5 @@
 Imports System.Reflection
 Imports System.IO
-Imports System.Data
 Imports Norverio.LicenseService.Interfaces
 
 ''' <summary>
@@ -21,7 +20,7 @@ Public Class SettingsHandler
         ' LicenseFolder is still set.
         If File.Exists(settingsPath) Then
             mSettings = New SettingsStore()
-            DirectCast(mSettings, DataSet).ReadXml(settingsPath)
+            mSettings.ReadXml(settingsPath)
             For Each aSetting As SettingsStore.SettingsRow In mSettings.Settings.Rows
                 ' Names match regardless of case; unknown names are ignored and a repeated name
                 ' keeps its last value.
