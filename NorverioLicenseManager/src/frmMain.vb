@@ -56,10 +56,10 @@ Public Class frmMain
             ChannelServices.RegisterChannel(mChannel, False)
 
             ' Register as client for remote object and instantiate the object
-            Dim serverName As String = "tcp://" + hostName + ":" + Trim(Str(port)) + "/NorverioLicenseServer"
+            Dim serverUrl As String = "tcp://" + hostName + ":" + Trim(Str(port)) + "/NorverioLicenseServer"
             ' GetObject only builds a proxy and contacts nothing, so an unreachable service first
             ' fails on the MachineID or StatusInquiry call.
-            mLicenseServer = Activator.GetObject(GetType(ILicenseServer), serverName)
+            mLicenseServer = Activator.GetObject(GetType(ILicenseServer), serverUrl)
         End If
     End Sub
 
